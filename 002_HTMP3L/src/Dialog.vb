@@ -63,7 +63,7 @@ Public Class Dialog
 
             If AskOverwrite(MP3DirPath) Then
                 Timer.Start()
-                AsyncHTMP3LMaker.MakeHTML(MP3DirPath, Listability, AddressOf AsyncHTMP3LMakerCallbackProc)
+                AsyncHTMP3LMaker.MakeHTML(AddressOf AsyncHTMP3LMakerCallbackProc, MP3DirPath, Listability)
                 ActionButton.BackColor = SystemColors.ControlLightLight
                 ActionButton.Text = "&Stop"
                 Running = True
@@ -113,7 +113,7 @@ Public Class Dialog
     End Sub
 
     Private Sub Dialog_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
-        With New RegistryBrowser(Registry.CurrentUser, RegistryBrowseMode.CreateOnMissing)
+        With New RegistryBrowser(Registry.CurrentUser, RegistryBrowseMode.ReadWriteCreate)
             If Not .BrowseIn(RegKeyPath) Is Nothing Then
                 .WriteBoolean(AskBoxRegName, AskBox.Checked)
                 .WriteBoolean(OpenBoxRegName, OpenBox.Checked)
@@ -180,7 +180,7 @@ Public Class Dialog
         With New RegistryBrowser(Registry.LocalMachine)
             If Not .BrowseIn( _
                     "Software\Microsoft\Windows\CurrentVersion\App Paths\" _
-                        & Filename, RegistryBrowseMode.CreateOnMissing _
+                        & Filename, RegistryBrowseMode.ReadWriteCreate _
                     ) _
                     Is Nothing Then .WriteString(Nothing, Path)
 

@@ -163,7 +163,7 @@ Public Class HTMP3LMaker
             For ATN As Integer = 0 To ATNN
                 ' Assumes the four link colour IDs follow LinkColor in the order link, visited,
                 ' hover, active.
-                htmlc = HTMLOptions(HTMLOptionID.LinkColor + ATN)
+                htmlc = HTMLOptions(CType(HTMLOptionID.LinkColor + ATN, HTMLOptionID))
                 If Not htmlc.IsDefault Then Write2HTML("A:" & AnchTypeNames(ATN) & " { color:#" & htmlc.ToString & " }")
             Next
         End If

@@ -76,11 +76,11 @@ Public Class TrackInfo : Implements ILinkInfo, IUnstruckable
         Return New BitArray(MyMask)
     End Function
 
-    Public Function GetUnstruckableNotations() As System.Collections.BitArray
+    Public Function GetUnstruckableNotations() As System.Collections.BitArray Implements IUnstruckable.GetUnstruckableNotations
         If MyStruckness IsNot Nothing Then Return MyStruckness.GetNotations
     End Function
 
-    Public Function GetUnstruckableNumber(ByRef id As Integer) As DiscTrackNumber
+    Public Function GetUnstruckableNumber(ByRef id As Integer) As DiscTrackNumber Implements IUnstruckable.GetUnstruckableNumber
         If MyStruckness IsNot Nothing Then
             Dim s As Struckness = MyStruckness
             GetUnstruckableNumber = s.Number : id = s.NumberPatternID
@@ -186,7 +186,7 @@ Finally_:
 #Region "Other title element commands"
     Private MyUnderscoredTitle As String
     Private MyTitle As String 'This holds a nonunderscored version of MyUnderscoredTitle.
-    Public ReadOnly Property Title() As String
+    Public ReadOnly Property Title() As String Implements ILinkInfo.Title
         Get
             Return MyUnderscoredTitle.Substring(MyCutPoint)
         End Get

@@ -53,13 +53,13 @@ Public Class TrackList : Implements IEnumerable, ILinkInfoPack
     Private Function Unstruck(ByVal Plan As IUnstruckPlan) As Boolean
         Dim ActKey As Integer, QualifiedTracks As ArrayList, objPD As TrackInfo, objNum As DiscTrackNumber
         For Each objPD In MyList
-            ' A single LoseGame aborts the whole plan with no track changed.
+            ' A single Abort ends the whole plan with no track changed.
             Select Case Plan.Ponderate(objPD)
-                Case PonderateResult.Unstruck
+                Case PonderateResult.In
                     If QualifiedTracks Is Nothing Then QualifiedTracks = New ArrayList
                     QualifiedTracks.Add(objPD)
-                Case PonderateResult.Nonstruck
-                Case PonderateResult.LoseGame : Exit Function
+                Case PonderateResult.Out
+                Case PonderateResult.Abort : Exit Function
             End Select
         Next
         ' Nothing changes unless some track qualified and Sign supplies the key.

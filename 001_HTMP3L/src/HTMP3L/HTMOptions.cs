@@ -13,6 +13,12 @@ namespace HTMP3L
 	public enum HTMLOptionID { BackgroundColor , TextColor , LinkColor , VisitedLinkColor , HoverLinkColor , ActiveLinkColor , LinkTextDeco }
 
 	/// <summary>
+	/// Value of an HTML option.
+	/// </summary>
+	public interface IHTMLOptionValue {
+	}
+
+	/// <summary>
 	/// Option value that can be stored as a single integer.
 	/// </summary>
 	public interface IInt32EncodableHTMLOptionValue : IHTMLOptionValue {
