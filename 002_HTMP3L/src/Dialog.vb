@@ -46,7 +46,7 @@ Public Class Dialog
     Dim Running As Boolean
     Dim Title As String
 
-    Dim Listability As InputScheme
+    Dim Listability As InputScheme = InputScheme.MP3Scheme
 
     Private Sub ActionButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ActionButton.Click
         If Running Then
