@@ -28,7 +28,8 @@ public sealed class Struckness
 	}
 	
 	/// <summary>
-	/// Returns one bit per global slot; a slot is set when its cut point is non-negative. Slots
+	/// Returns one bit per global slot; a slot is set when its cut point is positive, as every met
+	/// half division moves it on, while unmet and never-set slots hold -1 or 0. Slots
 	/// before m_firstPhraseIndex stay false, so keys from different entries share one bit space.
 	/// </summary>
 	public BitArray GetNotations() {
@@ -38,7 +39,7 @@ public sealed class Struckness
 		int n = a.Length;
 		BitArray bits = new BitArray(offset + n);
 		for (int i = 0 ; i < n ; i++) {
-			bits[offset++] = a[i] >= 0;
+			bits[offset++] = a[i] > 0;
 		}
 		return bits;
 	}
@@ -244,15 +245,16 @@ public class UnstruckPlan1 : UnstruckPlan
 	/// </summary>
 	private BitArray m_bits_A; // everything
 	private BitArray m_bits_B; // signable only
+	private int m_key;
 
 	protected override PonderateResult PonderateImpl(IUnstruckable unstruckable) {
 		BitArray bits = unstruckable.GetNotations();
 		BitArray bitsB = unstruckable.GetUnstruckableNotations();
 		PonderateResult pr;
 		if (bitsB != null) {
-			// BitArray.Or and And modify the receiver in place and return it, so bitsB itself is
-			// changed here.
-			m_bits_B = (m_bits_B == null ? bitsB : bitsB.Or(m_bits_B));
+			// BitArray.Or and And modify the receiver in place and return it, so the union grows in
+			// m_bits_B and bitsB keeps this entry's own bits.
+			m_bits_B = (m_bits_B == null ? bitsB : m_bits_B.Or(bitsB));
 			bits = bits.Or(bitsB);
 			pr = PonderateResult.In;
 		} else {
@@ -270,11 +272,18 @@ public class UnstruckPlan1 : UnstruckPlan
 		BitArray bits = m_bits_A.And(m_bits_B);
 		for (int i = 0, n = bits.Length ; i < n ; ++i) {
 			if (bits[i]) {
-				key = i;
+				key = m_key = i;
 				return true;
 			}
 		}
 		return false;
+	}
+
+	/// <summary>
+	/// An entry whose mask already holds the signed slot was cut there for good.
+	/// </summary>
+	protected override bool IsInPlanImpl(IUnstruckable unstruckable) {
+		return unstruckable.GetUnstruckableNotations()[m_key];
 	}
 }
 
