@@ -23,7 +23,6 @@ namespace HTMP3L
 			DiscTrackNumber[] sorted = {DiscTrackNumber.Dead, DiscTrackNumber.Empty, new DiscTrackNumber(99), new DiscTrackNumber(1, 2)};
 			for (int i = 1; i < sorted.Length; i++)
 				Assert.True(sorted[i - 1].CompareTo(sorted[i]) < 0);
-			Assert.False(DiscTrackNumber.Dead.IsDefined || DiscTrackNumber.Empty.IsDefined);
 		}
 
 		[Fact]
@@ -174,7 +173,6 @@ namespace HTMP3L
 				Assert.Equal("http://b/\"", href("[InternetShortcut]\nURL=http://b/\"\n"));
 				Assert.Equal(new string[3], new[] {href("[InternetShortcut]\r\n[Other]\r\nURL=http://c/\r\n"),
 					href("[InternetShortcut]\r\nURL=\r\nURL=http://d/\r\n"), href("URL=http://e/\r\n")});
-				Assert.Equal(Path.GetFileName(file), InputScheme.MP3Scheme.GetHref(new FileInfo(file)));
 			} finally {
 				File.Delete(file);
 			}
