@@ -63,10 +63,10 @@ Public Class Dialog
 
             If AskOverwrite(MP3DirPath) Then
                 Timer.Start()
-                AsyncHTMP3LMaker.MakeHTML(AddressOf AsyncHTMP3LMakerCallbackProc, MP3DirPath, Listability)
                 ActionButton.BackColor = SystemColors.ControlLightLight
                 ActionButton.Text = "&Stop"
                 Running = True
+                AsyncHTMP3LMaker.MakeHTML(AddressOf AsyncHTMP3LMakerCallbackProc, MP3DirPath, Listability)
             End If
         End If
     End Sub

@@ -116,9 +116,11 @@ Public Class JobTests
                 Box.Text = Root
                 CType(First.Controls("OpenBox"), CheckBox).Checked = False
                 CType(Action, Button).PerformClick()
+                Dim Deadline = DateTime.Now.AddSeconds(5)
                 Do
                     Thread.Sleep(10)
-                Loop Until Action.Text = "&Start"
+                Loop Until Action.Text = "&Start" OrElse DateTime.Now > Deadline
+                Assert.Equal("&Start", Action.Text)
                 Assert.Contains("01 - One.MP3", File.ReadAllText(Path.Combine(Root, "index.html")))
                 CType(First.Controls("AskBox"), CheckBox).Checked = False
                 CType(First.Controls("IEShortcutButton"), RadioButton).PerformClick()
