@@ -30,9 +30,10 @@ namespace HTMP3L
 			DiscTrackNumberSet plain = new DiscTrackNumberSet(), discs = new DiscTrackNumberSet();
 			Assert.True(plain.Add(new DiscTrackNumber(7)) && plain.Add(new DiscTrackNumber(3)));
 			Assert.False(plain.Add(new DiscTrackNumber(7)) || plain.Add(DiscTrackNumber.Dead) || plain.Add(DiscTrackNumber.Empty));
+			Assert.True(plain.Add(new DiscTrackNumber(1, 7)) && plain.Add(new DiscTrackNumber(2, 3)));
 			Assert.True(discs.Add(new DiscTrackNumber(1, 5)) && discs.Add(new DiscTrackNumber(2, 3)) && discs.Add(new DiscTrackNumber(9, 99)));
 			Assert.False(discs.Add(new DiscTrackNumber(2, 3)));
-			Assert.Equal(new[] {2, 7, 3}, new[] {plain.Count, plain.GetLastTrackNumber(0), discs.Count});
+			Assert.Equal(new[] {4, 7, 3}, new[] {plain.Count, plain.GetLastTrackNumber(0), discs.Count});
 			Assert.Equal(new[] {5, 3, 0, 99}, new[] {discs.GetLastTrackNumber(1), discs.GetLastTrackNumber(2),
 				discs.GetLastTrackNumber(3), discs.GetLastTrackNumber(9)});
 		}
@@ -127,13 +128,13 @@ namespace HTMP3L
 			Assert.Equal(new[] {null, null, "Three"}, Titles(album.EnumerateDisclessNumberedLinks()));
 			Assert.Equal(new[] {"A", "b"}, Titles(album.EnumerateLooseLinks()));
 			Assert.False(album.AnySubDiscs);
-			MemLinkSection box = new MemLinkSection("Box", new Pack(new Link("201", "x"), new Link("102", "y")));
+			MemLinkSection box = new MemLinkSection("Box", new Pack(new Link("201", "x"), new Link("102", "y"), new Link("02", "z")));
 			Assert.True(box.AnySubDiscs);
 			Assert.Null(box.EnumerateDisclessNumberedLinks());
 			ArrayList discs = new ArrayList();
 			foreach (MemLinkDisc disc in box.GetDiscs())
 				discs.Add(disc.Number + ":" + string.Join(",", Titles(disc.GetEnumerator())));
-			Assert.Equal(new[] {"1:,y", "2:x"}, discs.ToArray());
+			Assert.Equal(new[] {"0:,z", "1:,y", "2:x"}, discs.ToArray());
 		}
 
 		[Fact]

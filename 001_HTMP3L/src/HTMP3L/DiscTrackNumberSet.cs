@@ -40,19 +40,18 @@ namespace HTMP3L {
 			int discNr = number.DiscNumber;
 
 			if (discNr == 0) {
-			  // Tracks without a disc use bits 0 to 98. Tracks on discs use (disc-1)*99 + track-1,
-			  // up to 890 for disc 9 track 99.
+			  // Tracks without a disc use bits 0 to 98. Tracks on discs use disc*99 + track-1,
+			  // from 99 for disc 1 track 1 up to 989 for disc 9 track 99.
 			  ix = trackNr - 1;
 			  max = 99;
 
 			  if (m_lastTrackNr < trackNr)
 				m_lastTrackNr = trackNr;
 			} else {
-			  ix = (discNr - 1) * 99 + trackNr - 1;
-			  // The array size is fixed by the first defined number added, at 99 or 891 bits. If
-			  // the first number has no disc, a later disc number overflows it, and the indexer
-			  // throws.
-			  max = 891;
+			  ix = discNr * 99 + trackNr - 1;
+			  // The array starts at 99 bits while only numbers without a disc were added, and grows
+			  // to 990 bits with the first disc number.
+			  max = 990;
 
 			  if (m_lastTrackNrs == null)
 				m_lastTrackNrs = new byte[9];
@@ -64,6 +63,8 @@ namespace HTMP3L {
 			//----------------------------
 			if (m_bits == null)
 			  m_bits = new BitArray(max);
+			else if (m_bits.Length < max)
+			  m_bits.Length = max;
 
 			// A duplicate number leaves the set and Count unchanged and returns false.
 			added = (! m_bits[ix]);

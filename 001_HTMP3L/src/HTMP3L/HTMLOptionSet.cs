@@ -1,6 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.Reflection;
+using System.Runtime.CompilerServices;
 
 using System.ComponentModel;
 using Microsoft.Win32;
@@ -44,9 +45,11 @@ namespace HTMP3L {
 		/// </summary>
 		[HTMLOptionProperty(HTMLOptionID.ActiveLinkColor)]
 		public HTMLColor ActiveLinkColor {
+          [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
           get {
 			return (HTMLColor) ThisOption;
           }
+          [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
           set {
 			ThisOption = value;
           }
@@ -58,9 +61,11 @@ namespace HTMP3L {
 		/// </summary>
 		[HTMLOptionProperty(HTMLOptionID.BackgroundColor)]
 		public HTMLColor BackgroundColor {
+          [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
           get {
 			return (HTMLColor) ThisOption;
           }
+          [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
           set {
 			ThisOption = value;
           }
@@ -72,9 +77,11 @@ namespace HTMP3L {
 		/// </summary>
 		[HTMLOptionProperty(HTMLOptionID.HoverLinkColor)]
 		public HTMLColor HoverLinkColor {
+          [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
           get {
 			return (HTMLColor) ThisOption;
           }
+          [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
           set {
 			ThisOption = value;
           }
@@ -86,9 +93,11 @@ namespace HTMP3L {
 		/// </summary>
 		[HTMLOptionProperty(HTMLOptionID.LinkColor)]
 		public HTMLColor LinkColor {
+          [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
           get {
 			return (HTMLColor) ThisOption;
           }
+          [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
           set {
 			ThisOption = value;
           }
@@ -100,9 +109,11 @@ namespace HTMP3L {
 		/// </summary>
 		[HTMLOptionProperty(HTMLOptionID.LinkTextDeco)]
 		public HTMLLinkTextDeco LinkTextDeco {
+          [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
           get {
 			return (HTMLLinkTextDeco) ThisOption;
           }
+          [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
           set {
 			ThisOption = value;
           }
@@ -114,9 +125,11 @@ namespace HTMP3L {
 		/// </summary>
 		[HTMLOptionProperty(HTMLOptionID.TextColor)]
 		public HTMLColor TextColor {
+          [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
           get {
 			return (HTMLColor) ThisOption;
           }
+          [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
           set {
 			ThisOption = value;
           }
@@ -128,9 +141,11 @@ namespace HTMP3L {
 		/// </summary>
 		[HTMLOptionProperty(HTMLOptionID.VisitedLinkColor)]
 		public HTMLColor VisitedLinkColor {
+          [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
           get {
 			return (HTMLColor) ThisOption;
           }
+          [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
           set {
 			ThisOption = value;
           }
@@ -246,6 +261,7 @@ namespace HTMP3L {
 		}
 
 
+		[MethodImpl(MethodImplOptions.NoInlining)]
 		private static HTMLOption GetThisOption() {
 		  MethodBase mi;
 
@@ -253,8 +269,9 @@ namespace HTMP3L {
 
 		  do {
             // The caller is found by walking the stack. Private frames, such as the ThisOption
-            // accessor, are skipped until the public get_ or set_ method is reached. Inlining
-            // could change which frames appear.
+            // accessor, are skipped until the public get_ or set_ method is reached. That method
+            // is kept from inlining and tail calls, and this one from inlining, so that both
+            // frames appear.
             mi = new StackFrame(++i).GetMethod();
 		  } while (mi.IsPrivate);   //skip the accessor method
 

@@ -290,8 +290,10 @@ namespace HTMP3L
 			}
 			else
 			{
+				// When extra discs exist, disc-0 tracks become a disc of their own, sorted first.
+				if(numberedLinks[0] != null)
+					extraDiscs.Add(0, new MemLinkDisc(0, numberedLinks[0]));
 				MemLinkDisc[] aDiscs = new MemLinkDisc[extraDiscs.Count];
-				// When extra discs exist, disc-0 tracks are not in this array.
 				extraDiscs.Values.CopyTo(aDiscs, 0);
 				m_numberedLinks = aDiscs;
 				m_flags = Flags.AnySubDiscs;
