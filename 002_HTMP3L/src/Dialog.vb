@@ -140,12 +140,13 @@ Public Class Dialog
                 End If
 
                 'Save input list
-                If .BrowseIn("LastUsedInputList") Is Nothing Then Exit Sub
-                For i = 0 To RootDirBox.Items.Count - 1
-                    ' Names run "1", "2", and so on, with "1" the most recent path, since index 0
-                    ' is the newest.
-                    .WriteString((i + 1).ToString(), CStr(RootDirBox.Items(i)))
-                Next
+                If .BrowseIn("LastUsedInputList") IsNot Nothing Then
+                    For i = 0 To RootDirBox.Items.Count - 1
+                        ' Names run "1", "2", and so on, with "1" the most recent path, since index
+                        ' 0 is the newest.
+                        .WriteString((i + 1).ToString(), CStr(RootDirBox.Items(i)))
+                    Next
+                End If
             End If
             .Close()
         End With

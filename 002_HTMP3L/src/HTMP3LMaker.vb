@@ -50,6 +50,7 @@ Public Class HTMP3LMaker
             MainSection = Nothing
             MP3Count = Nothing
             PurgerList = Nothing
+            If SW IsNot Nothing Then SW.Close()
             SW = Nothing
             TPC.Reset()
 

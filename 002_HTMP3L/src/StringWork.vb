@@ -1,8 +1,8 @@
 Module StringWork
     Public Function ISO8601TimeStamp(ByVal DateTime As DateTime) As String
         ' Converted to UTC and formatted with invariant culture info, so the digits and separators
-        ' do not depend on the user's culture.
-        Return DateTime.ToUniversalTime.ToString( _
+        ' do not depend on the user's culture. As a DateTimeOffset, the zone is its own +00:00.
+        Return New DateTimeOffset(DateTime).ToUniversalTime.ToString( _
         "yyyy'-'MM'-'dd'T'HH':'mm':'sszzz", System.Globalization.DateTimeFormatInfo.InvariantInfo)
     End Function
 
