@@ -229,9 +229,8 @@ Public Class Dialog
                 'Restore input list
                 If .BrowseIn("LastUsedInputList") IsNot Nothing Then
                     ' Saved entries are read from "8" down to "1", and each one is inserted at the
-                    ' top, so entry "1" ends up first again. Seven matches RootDirBoxItemsCount -
-                    ' 1.
-                    For i = 7 To 0 Step -1
+                    ' top, so entry "1" ends up first again.
+                    For i = RootDirBoxItemsCount - 1 To 0 Step -1
                         SValue = .ReadString((i + 1).ToString())
                         If SValue IsNot Nothing Then
                             AddMP3DirPath(SValue)

@@ -7,8 +7,7 @@ Public Class HTMP3LMaker
     Private MP3Count As Integer
     Private PurgerList As PhrasePurgerList
     ''' <summary>
-    ''' False means idle, True means running, and UseDefault means a Break was requested. The checks
-    ''' against -1 test for TriState.True.
+    ''' False means idle, True means running, and UseDefault means a Break was requested.
     ''' </summary>
     Private Running As TriState
     Private SW As System.IO.StreamWriter
@@ -120,7 +119,7 @@ Public Class HTMP3LMaker
         ProcessDir(MusicDir, "", 0, MainSection)
 
         ' Start writing output file:
-        If Running <> -1 Then Return Nothing
+        If Running <> TriState.True Then Return Nothing
 
         Dim MyTitle As String = Listability.GetTitle(MP3DirPath)
         ' The page always goes to index.html in the scanned folder. CreateText writes UTF-8, which
@@ -184,7 +183,7 @@ Public Class HTMP3LMaker
 
         ' A Break while lists were written leaves a partial page. It is closed and deleted, and
         ' Nothing is returned.
-        If Running <> -1 Then
+        If Running <> TriState.True Then
             SW.Close()
             mainfile.Delete()
             Return Nothing
@@ -215,7 +214,7 @@ Public Class HTMP3LMaker
         If Initials.GetLength(0) >= 2 Then AnchorNames = New AnchorNameProvider
 
         For Each Section As MemLinkSection In MainSection
-            If Running <> -1 Then Return
+            If Running <> TriState.True Then Return
 
             Dim HTML_Path As String = Section.Path, AnchorPre, AnchorPost As String
             Dim Htmlized As String

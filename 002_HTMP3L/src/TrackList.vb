@@ -40,7 +40,7 @@ Public Class TrackList : Implements IEnumerable, ILinkInfoPack
 
     Public Function GetLastTrackNr(ByVal DiscNr As Integer) As Integer Implements ILinkInfoPack.GetLastTrackNr
         ' Only disc numbers 0 to 9 are accepted.
-        If DiscNr > 9 Or DiscNr < 0 Then Throw New ArgumentOutOfRangeException
+        If DiscNr > DiscTrackNumber.MaxDiscNumber Or DiscNr < 0 Then Throw New ArgumentOutOfRangeException
         Return MyDTNS.GetLastTrackNumber(DiscNr)
     End Function
 

@@ -43,18 +43,18 @@ namespace HTMP3L {
 			  // Tracks without a disc use bits 0 to 98. Tracks on discs use disc*99 + track-1,
 			  // from 99 for disc 1 track 1 up to 989 for disc 9 track 99.
 			  ix = trackNr - 1;
-			  max = 99;
+			  max = DiscTrackNumber.MaxTrackNumber;
 
 			  if (m_lastTrackNr < trackNr)
 				m_lastTrackNr = trackNr;
 			} else {
-			  ix = discNr * 99 + trackNr - 1;
+			  ix = discNr * DiscTrackNumber.MaxTrackNumber + trackNr - 1;
 			  // The array starts at 99 bits while only numbers without a disc were added, and grows
 			  // to 990 bits with the first disc number.
-			  max = 990;
+			  max = (DiscTrackNumber.MaxDiscNumber + 1) * DiscTrackNumber.MaxTrackNumber;
 
 			  if (m_lastTrackNrs == null)
-				m_lastTrackNrs = new byte[9];
+				m_lastTrackNrs = new byte[DiscTrackNumber.MaxDiscNumber];
 
 			  if (m_lastTrackNrs[discNr - 1] < trackNr)
 				m_lastTrackNrs[discNr - 1] = (byte) trackNr;

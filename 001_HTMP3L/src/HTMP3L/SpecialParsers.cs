@@ -239,7 +239,7 @@ namespace HTMP3L
 			// exact initial size for the ArrayLists..
 			ArrayList looseLinks = null;
 			// Disc numbers index this array directly, so they must lie between 0 and 9.
-			MemLink[][] numberedLinks = new MemLink[10][];
+			MemLink[][] numberedLinks = new MemLink[DiscTrackNumber.MaxDiscNumber + 1][];
 			SortedList extraDiscs = null;
 			MemLink tmp;
 

@@ -170,18 +170,18 @@ namespace HTMP3L.GUI
 
 		protected override void PutControls()
 		{
-			string[] button_names = new string[3] {"&Default", "&Underline", "&None"};
+			string[] buttonNames = {"&Default", "&Underline", "&None"};
 
 			int x = 0;
 			// TabIndex doubles as the value index read back in Button_Click, so the order of names
 			// must match the value's integers.
-			for(int i = 0; i < 3; ++i)
+			for(int i = 0; i < buttonNames.Length; ++i)
 			{
 				RadioButton rb = new RadioButton();
 				rb.Click += Button_Click;
 				rb.FlatStyle = FlatStyle.Popup;
 				rb.TabIndex = i;
-				rb.Text = button_names[i];
+				rb.Text = buttonNames[i];
 				rb.SetBounds(x, 0, 80, 20);
 				x += 80;
 				PanelControls.Add(rb);

@@ -286,7 +286,7 @@ namespace Microsoft.Win32 {
 		}
 
 		private static bool IsInvalidMode(RegistryBrowseMode mode) {
-			return (int)mode < 0 || (int)mode > 2;
+			return mode < RegistryBrowseMode.ReadOnly || mode > RegistryBrowseMode.ReadWriteCreate;
 		}
 
 		private bool TestRegDword(string name, bool booleanize) {
