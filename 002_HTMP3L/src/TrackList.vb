@@ -8,9 +8,9 @@ Public Class TrackList : Implements IEnumerable, ILinkInfoPack
         For Each objFile As System.IO.FileInfo In Files
             href = Listability.GetHref(objFile)
             If href Is Nothing Then Continue For
-            Dim objPD As New TrackInfo(objFile.Name, href, Phrases, purgingnumbers)
-            Adding(objPD)
-            MyList.Add(objPD)
+            Dim objTrack As New TrackInfo(objFile.Name, href, Phrases, purgingnumbers)
+            Adding(objTrack)
+            MyList.Add(objTrack)
         Next
 
         ' Plan 1 is applied repeatedly until it changes nothing.
@@ -51,13 +51,13 @@ Public Class TrackList : Implements IEnumerable, ILinkInfoPack
     End Property
 
     Private Function Unstruck(ByVal Plan As IUnstruckPlan) As Boolean
-        Dim ActKey As Integer, QualifiedTracks As ArrayList, objPD As TrackInfo, objNum As DiscTrackNumber
-        For Each objPD In MyList
+        Dim ActKey As Integer, QualifiedTracks As ArrayList, objTrack As TrackInfo, objNum As DiscTrackNumber
+        For Each objTrack In MyList
             ' A single Abort ends the whole plan with no track changed.
-            Select Case Plan.Ponderate(objPD)
+            Select Case Plan.Ponderate(objTrack)
                 Case PonderateResult.In
                     If QualifiedTracks Is Nothing Then QualifiedTracks = New ArrayList
-                    QualifiedTracks.Add(objPD)
+                    QualifiedTracks.Add(objTrack)
                 Case PonderateResult.Out
                 Case PonderateResult.Abort : Exit Function
             End Select
@@ -65,11 +65,11 @@ Public Class TrackList : Implements IEnumerable, ILinkInfoPack
         ' Nothing changes unless some track qualified and Sign supplies the key.
         If QualifiedTracks Is Nothing OrElse Not Plan.Sign(ActKey) Then Exit Function
 
-        For Each objPD In QualifiedTracks
-            If Plan.IsInPlan(objPD) Then
+        For Each objTrack In QualifiedTracks
+            If Plan.IsInPlan(objTrack) Then
                 ' The number is read before Unstruck, so a track that had none registers its new
                 ' number. A duplicate is marked dead.
-                objNum = objPD.Number : objPD.Unstruck(ActKey) : If objNum.IsEmpty Then Adding(objPD)
+                objNum = objTrack.Number : objTrack.Unstruck(ActKey) : If objNum.IsEmpty Then Adding(objTrack)
             End If
         Next
         Return True

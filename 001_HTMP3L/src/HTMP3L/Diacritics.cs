@@ -30,7 +30,7 @@ namespace HTMP3L {
 		public static bool Normalize(char src, out string dest, bool ungermanize) {
 		  // This is set when src is one of the German characters, i.e. its table entry has the
 		  // high bit set.
-		  bool ufAssigned;
+		  bool isGerman;
 
 		  // Only characters from U+00C0 to U+017E are looked up. All others are copied unchanged
 		  // and return false.
@@ -49,24 +49,24 @@ namespace HTMP3L {
 				return true;
 			  }
 
-			  ufAssigned = true;
+			  isGerman = true;
 			} else
-			  ufAssigned = false;
+			  isGerman = false;
 
 			// A zero index after masking means there is no plain form, so the character itself is
 			// returned below.
 			if ((i &= c_naturalIndexMask) != 0) {
 		      dest = c_naturalDests[i];
 		      // The return value reports the German flag, not whether any replacement took place.
-		      return ufAssigned;
+		      return isGerman;
 			}
 
 		  } else
-			ufAssigned = false;
+			isGerman = false;
 
 		  dest = src.ToString();
 
-		  return ufAssigned;
+		  return isGerman;
 		}
 
 
@@ -199,7 +199,7 @@ namespace HTMP3L {
 
 
 		/// <summary>
-		/// Bit mask for the indexes in c_natDests
+		/// Bit mask for the indexes in c_naturalDests
 		/// so that the highest bit (i.e. B7) marks a germanized char.
 		/// </summary>
 		private const byte c_naturalIndexMask = 0x7f;

@@ -23,21 +23,21 @@ namespace HTMP3L
 		/// <summary>
 		/// Matches the section header line that starts the shortcut data.
 		/// </summary>
-		private static readonly Regex c_urlRegex1 =
+		private static readonly Regex c_shortcutSectionRegex =
 			StrWork.CreateCompiledRegex(
 				@"(?i)^\s*\[\s*InternetShortcut\s*\]");
 
 		/// <summary>
 		/// Any later line starting with a bracket begins another section and ends the search.
 		/// </summary>
-		private static readonly Regex c_urlRegex2 =
+		private static readonly Regex c_sectionRegex =
 			StrWork.CreateCompiledRegex(@"^\s*\[");
 
 		/// <summary>
 		/// The URL value may be wrapped in double quotes; the back-reference requires a closing
 		/// quote only when an opening one was present.
 		/// </summary>
-		private static readonly Regex c_urlRegex3 =
+		private static readonly Regex c_urlLineRegex =
 			StrWork.CreateCompiledRegex(
 				@"(?i)^\s*URL\s*=\s*(?<quot>""?)(?<url>.*?)\k<quot>\s*$");
 
@@ -186,9 +186,9 @@ namespace HTMP3L
 					break;
 				if(foundTagLine)
 				{
-					if(c_urlRegex2.IsMatch(line))
+					if(c_sectionRegex.IsMatch(line))
 						break;
-					Match urlMatch = c_urlRegex3.Match(line);
+					Match urlMatch = c_urlLineRegex.Match(line);
 					if(urlMatch.Success)
 					{
 						string url = urlMatch.Groups["url"].Value;
@@ -202,7 +202,7 @@ namespace HTMP3L
 						break;
 					}
 				}
-				else if(c_urlRegex1.IsMatch(line))
+				else if(c_shortcutSectionRegex.IsMatch(line))
 				{
 					foundTagLine = true;
 				}
@@ -241,19 +241,19 @@ namespace HTMP3L
 			// Disc numbers index this array directly, so they must lie between 0 and 9.
 			MemLink[][] numberedLinks = new MemLink[DiscTrackNumber.MaxDiscNumber + 1][];
 			SortedList extraDiscs = null;
-			MemLink tmp;
+			MemLink memLink;
 
 			foreach(ILinkInfo link in links)
 			{
-				tmp.Href = link.Href;
-				tmp.Title = link.Title;
+				memLink.Href = link.Href;
+				memLink.Title = link.Title;
 
 				DiscTrackNumber number = link.Number;
 				if(number.IsDefined == false)
 				{
 					if(looseLinks == null)
 						looseLinks = new ArrayList(links.LooseCount);
-					looseLinks.Add(tmp);
+					looseLinks.Add(memLink);
 					continue;
 				}
 
@@ -279,7 +279,7 @@ namespace HTMP3L
 						extraDiscs.Add(disc, oneDisc);
 					}
 				}
-				discArray[track - 1] = tmp;
+				discArray[track - 1] = memLink;
 			}
 
 			if(extraDiscs == null)
@@ -396,12 +396,12 @@ namespace HTMP3L
 		{
 			ArrayList initials = new ArrayList();
 			IEnumerator enumerator = GetFollowersEnumerator(true);
-			string tmp = null;
+			string initial = null;
 			while(enumerator.MoveNext())
 			{
 				MemLinkSection thisSection = (MemLinkSection)enumerator.Current;
-				if(thisSection.GetNewInitial(ref tmp))
-					initials.Add(tmp);
+				if(thisSection.GetNewInitial(ref initial))
+					initials.Add(initial);
 			}
 
 			return (string[])initials.ToArray(typeof(string));

@@ -333,8 +333,8 @@ public class UnstruckPlan3 : UnstruckPlan
 		}
 		int id;
 		DiscTrackNumber number = unstruckable.GetUnstruckableNumber(out id);
-		int littleD = number.DiscNumber;
-		if (littleD == 0) {
+		int discNr = number.DiscNumber;
+		if (discNr == 0) {
 			return PonderateResult.Abort;
 		}
 		// m_discNr of zero marks the first accepted entry, since zero discs abort above.
@@ -342,12 +342,12 @@ public class UnstruckPlan3 : UnstruckPlan
 			if (m_id != id) {
 				return PonderateResult.Abort;
 			}
-			if (m_discNr != littleD) {
+			if (m_discNr != discNr) {
 				m_secondFound = true;
 			}
 		} else {
 			m_id = id;
-			m_discNr = littleD;
+			m_discNr = discNr;
 		}
 		return PonderateResult.In;
 	}

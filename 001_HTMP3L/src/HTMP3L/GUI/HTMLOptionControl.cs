@@ -244,7 +244,7 @@ namespace HTMP3L.GUI
 		protected override void PutControls()
 		{
 			Label borderLab = new Label();
-			Label redLab = new Label();
+			Label colorLab = new Label();
 			RadioButton customButton = new RadioButton();
 			RadioButton defaultButton = new RadioButton();
 			EventHandler clickHandler = new EventHandler(ClickHandler);
@@ -262,12 +262,12 @@ namespace HTMP3L.GUI
 
 			// The swatch is disabled so clicks fall through to the border label behind it at the
 			// same bounds, which opens the picker.
-			redLab.Enabled = false;
+			colorLab.Enabled = false;
 			path = new GraphicsPath();
 			path.AddEllipse(5, 2, 61, 15);
-			redLab.Region = new Region(path);
+			colorLab.Region = new Region(path);
 			path.Dispose();
-			redLab.SetBounds(80*2, 0, 72, 20);
+			colorLab.SetBounds(80*2, 0, 72, 20);
 
 			customButton.Click += clickHandler;
 			customButton.FlatStyle = FlatStyle.Popup;
@@ -281,10 +281,10 @@ namespace HTMP3L.GUI
 
 			// The swatch is added before the border label, so it sits on top in z-order.
 			PanelControls.AddRange(
-				new Control[] {defaultButton, customButton, redLab, borderLab});
+				new Control[] {defaultButton, customButton, colorLab, borderLab});
 
 			m_colorBorderLab = borderLab;
-			m_colorLab = redLab;
+			m_colorLab = colorLab;
 			m_customButton = customButton;
 			m_defaultButton = defaultButton;
 		}
