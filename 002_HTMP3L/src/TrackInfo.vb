@@ -82,8 +82,7 @@ Public Class TrackInfo : Implements ILinkInfo, IUnstruckable
 
     Public Function GetUnstruckableNumber(ByRef id As Integer) As DiscTrackNumber Implements IUnstruckable.GetUnstruckableNumber
         If MyStruckness IsNot Nothing Then
-            Dim s As Struckness = MyStruckness
-            GetUnstruckableNumber = s.Number : id = s.NumberPatternID
+            GetUnstruckableNumber = MyStruckness.Number : id = MyStruckness.NumberPatternID
         End If
     End Function
 
@@ -141,7 +140,7 @@ Public Class TrackInfo : Implements ILinkInfo, IUnstruckable
             NextPurgeFrom = PurgePhrase(i, CutPoints)
             If NextPurgeFrom >= 0 Then
                 ' After a full cut, purging restarts from the following phrase.
-                ReturnValue = i + 1 : Return ReturnValue
+                Return i + 1
             ElseIf NextPurgeFrom = -2 Then
                 s.SetPhraseCutPoints(i, CutPoints) : ReturnValue = -2
             End If

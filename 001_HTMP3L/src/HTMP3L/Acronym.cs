@@ -152,8 +152,7 @@ namespace HTMP3L {
 
 		  //loop and look for deviations
 
-		  string m = m_initials;
-		  int l = m.Length;
+		  int l = m_initials.Length;
           int i;
 
           // Extended matching compares only the first letter of each word against the initials,

@@ -235,7 +235,7 @@ namespace HTMP3L {
 		private static HTMLOption[] MakeOptions() {
 			HTMLColor c = HTMLColor.Default;
 
-		    HTMLOption[] options = new HTMLOption[] {
+		    return new HTMLOption[] {
 			  new HTMLOption(HTMLOptionID.BackgroundColor, "Background color", c),
 		      new HTMLOption(HTMLOptionID.TextColor, "Text color", c),
 		      new HTMLOption(HTMLOptionID.LinkColor, "Normal link color", c),
@@ -244,8 +244,6 @@ namespace HTMP3L {
 		      new HTMLOption(HTMLOptionID.ActiveLinkColor, "Active link color", c),
 			  new HTMLOption(HTMLOptionID.LinkTextDeco, "Link text decoration", HTMLLinkTextDeco.Default)
             };
-
-          return options;
 		}
 
 
@@ -306,11 +304,7 @@ namespace HTMP3L {
 
           //------------------------------
           public void CopyTo(Array array, int index) {
-		    try {
-              c_options.CopyTo(array, index);
-            } catch {
-              throw;
-		    }
+            c_options.CopyTo(array, index);
 		  }
 
 

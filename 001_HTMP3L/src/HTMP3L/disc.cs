@@ -51,11 +51,10 @@ public sealed class Struckness
 	public void GetUnstruckData(int key, out int cutPoint,
 		out int firstPhraseIndex, ref BitArray notations,
 		ref DiscTrackNumber number) {
-		int psIndex = m_firstPhraseIndex;
 		if (key >= 0) {
 			// Converts the global key back to a local slot; this assumes the key lies within this
 			// entry's phrase range.
-			cutPoint = m_phraseCutPoints[key - psIndex * c_CutPointsPerPhrase];
+			cutPoint = m_phraseCutPoints[key - m_firstPhraseIndex * c_CutPointsPerPhrase];
 			// Matching resumes at the phrase after the one owning the key, e.g. key 7 with 3 calls
 			// gives phrase 2, so next is 3.
 			firstPhraseIndex = key / c_CutPointsPerPhrase + 1;
@@ -63,7 +62,7 @@ public sealed class Struckness
 			notations[key] = true;
 		} else {
 			cutPoint = NumberPatternCutPoint;
-			firstPhraseIndex = psIndex;
+			firstPhraseIndex = m_firstPhraseIndex;
 			number = Number;
 		}
 	}
@@ -213,10 +212,6 @@ public abstract class UnstruckPlan : IUnstruckPlan
 
 	public PonderateResult Ponderate(IUnstruckable unstruckable) {
 		PonderateResult pr = PonderateImpl(unstruckable);
-		switch (pr) {
-		case PonderateResult.In: m_status = Status.Valid; break;
-		case PonderateResult.Abort: m_status = Status.Invalid; break;
-		}
 		m_status = (pr == PonderateResult.Abort ? Status.Invalid : Status.Valid);
 		return pr;
 	}
