@@ -5,8 +5,8 @@ set -uo pipefail
 cd "$(dirname "$0")"
 dotnet build HTMP3L.slnx || exit 1
 runner=${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
-run=(env MONO_IOMAP=all mono "$runner" 001_HTMP3L/tests/bin/Debug/net48/HTMP3L.Library.Tests.dll
-     002_HTMP3L/tests/bin/Debug/net48/HTMP3L.Tests.dll -noappdomain)
+run=(env MONO_IOMAP=all mono "$runner" HTMP3L.Library/tests/bin/Debug/net48/HTMP3L.Library.Tests.dll
+     HTMP3L/tests/bin/Debug/net48/HTMP3L.Tests.dll -noappdomain)
 if [ -z "${DISPLAY:-}" ]; then run=(xvfb-run -a "${run[@]}"); fi
 output=$("${run[@]}" 2>&1)
 status=$?
